@@ -1,0 +1,28 @@
+Public Class FrmTipoPorta
+    ''' <summary>
+    ''' 0 normal, 1 tilting, 2 drawer front. Closing without a button keeps the previous value,
+    ''' which is 0 (normal) on first use.
+    ''' </summary>
+    Public ptt As Integer
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        ptt = 0
+        Me.Hide()
+
+    End Sub
+
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+        ptt = 1
+        Me.Hide()
+    End Sub
+
+    Private Sub FrmTipoPorta_FormClosing(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.FormClosing
+        If IsNothing(e) Then
+
+        End If
+    End Sub
+
+    Private Sub btnFrenteGV_Click(sender As Object, e As EventArgs) Handles btnFrenteGV.Click
+        ptt = 2
+        Me.Hide()
+    End Sub
+End Class
