@@ -6,7 +6,7 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all
 export NTLM_USER_FILE="$PWD/stubs/ntlm-user"
 status=0
-for proj in */src/*.vbproj tests/*/*.vbproj; do
+for proj in stubs/*/*.vbproj */src/*.vbproj tests/*/*.vbproj; do
     [ -f "$proj" ] || continue
     dotnet build -nologo -v q "$proj" || exit 1
 done
