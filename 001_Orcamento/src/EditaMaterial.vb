@@ -63,6 +63,17 @@ Public Class EditaMaterial
     Private Shared Function acedGetSym(ByVal args As String, ByRef result As IntPtr) As Integer
     End Function
 
+    'LÊ O VALOR (TEXTO) DE UMA VARIÁVEL DO LISP
+    Public Function LerVar(ByVal nome As String) As String
+        Dim rb As IntPtr = IntPtr.Zero
+        LerVar = Nothing
+        acedGetSym(nome, rb)
+        If rb = IntPtr.Zero Then Exit Function
+        For Each tv As TypedValue In ResultBuffer.Create(rb, True)
+            If tv.TypeCode = RTSTR Then Return tv.Value
+        Next
+    End Function
+
     'COMANDO DE ATUALIZAÇÃO DOS MATERIAIS DA PEÇA
     Private Const SqlAtualizaPeca As String = "UPDATE dbo.Pecas SET Material= @Material, RevestimentoExt = @RevestimentoExt, RevestimentoInt = @RevestimentoInt, " _
                                             & "FitaEsq = @FitaEsq, FitaDir = @FitaDir, FitaAcima = @FitaAcima, FitaAbaixo = @FitaAbaixo, Outros = @Outros " _

@@ -1,0 +1,16 @@
+Public Class FrmTampo
+    ''' <summary>
+    ''' 0 tampo, 1 espelho.
+    ''' </summary>
+    Public tp As Integer
+
+    Private Sub btnTampo_Click(sender As Object, e As EventArgs) Handles btnTampo.Click
+        tp = 0
+        Me.Hide()
+    End Sub
+
+    Private Sub btnEspelho_Click(sender As Object, e As EventArgs) Handles btnEspelho.Click
+        tp = 1
+        Me.Hide()
+    End Sub
+End Class
