@@ -29,10 +29,10 @@ Public Class ListarEntidades
 
     <CommandMethod("LTP")> _
     Private Sub Lista()
-        ' The list opens in the program Windows associates with .txt. Nothing happens until LNV
-        ' has written it.
+        ' The list opens in the system's file opener, xdg-open (Mono opens no document by itself).
+        ' Nothing happens until LNV has written it.
         If File.Exists(My.Application.Info.DirectoryPath & "\listaelementos.txt") Then
-            Process.Start(My.Application.Info.DirectoryPath & "\listaelementos.txt")
+            Process.Start("xdg-open", """" & My.Application.Info.DirectoryPath & "\listaelementos.txt""")
         End If
     End Sub
 
