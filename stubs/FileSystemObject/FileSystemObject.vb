@@ -21,7 +21,7 @@ Public Class TextStream
     Private ReadOnly writer As StreamWriter
 
     Friend Sub New(s As FileStream)
-        If s.CanRead Then reader = New StreamReader(s, Text.Encoding.Default) Else writer = New StreamWriter(s, Text.Encoding.Default)
+        If s.CanRead Then reader = New StreamReader(s) Else writer = New StreamWriter(s)
     End Sub
 
     Public ReadOnly Property AtEndOfStream As Boolean
