@@ -5,8 +5,8 @@ Imports System.Diagnostics
 Public Class Form1
 
     'CONFIGURACOES DO SERVIDOR DE ATUALIZACAO
-    Dim updateServer As String = "http://www.updates.example/"
-    Dim updateFileName As String = "ftp://ftp.updates.example/public_html/arquivos/"
+    Dim updateServer As String = My.Settings.updateServer
+    Dim updateFileName As String = My.Settings.updateFileName
     Dim updateUserName As String = "FTP_USERNAME_PLACEHOLDER"
     Dim updatePassword As String = "FTP_PASSWORD_PLACEHOLDER"
 
@@ -63,7 +63,7 @@ Public Class Form1
         Dim NomePasta As String
         NomePasta = DiretorioProg.Substring(0, DiretorioProg.LastIndexOf("\"))
         'RECUPERA APENAS O NOME DA PASTA CONTENDO A VERSAO INSTALADA
-        If LCase(strNomePastaCAD.Substring(0, strNomePastaCAD.Length - 2)) = "cynevex16" Then
+        If LCase(strNomePastaCAD.Substring(0, strNomePastaCAD.Length - 2)) = "\cynevex16" Then
             If LCase(NomePasta.Substring(NomePasta.LastIndexOf("\"))) = "\cynevex16m" Then
                 Version = "marceneiro"
             ElseIf LCase(NomePasta.Substring(NomePasta.LastIndexOf("\"))) = "\cynevex16d" Then
