@@ -1322,8 +1322,13 @@ Public Class EditaMaterial
     'FILTRAR CHAPAS
     Private Sub FiltrarChapas(Esp As Double)
 
-        ' The grid will not hide the row holding the current cell, so the selection is cleared
-        ' before every row is hidden.
+        ' The grid will not hide the row holding the current cell, nor (under Mono) the row at the
+        ' currency manager's position, so that position goes to a board of this thickness and the
+        ' selection is cleared before the other rows are hidden.
+        Dim cm As CurrencyManager = Me.BindingContext(DtvChapas.DataSource)
+        For k As Integer = 0 To DtvChapas.Rows.Count - 1
+            If CDbl(Replace(DtvChapas.Item(5, k).Value, ",", ".")) = Esp Then cm.Position = k
+        Next
         DtvChapas.CurrentCell = Nothing
         Dim i As Integer
         Dim j As Integer
@@ -1335,7 +1340,7 @@ Public Class EditaMaterial
             ' All rows are hidden, then only boards whose column 5 equals the requested thickness
             ' are shown again.
             For i = DtvChapas.Rows.Count - 1 To 0 Step -1
-                DtvChapas.Rows(i).Visible = False
+                If i <> cm.Position Then DtvChapas.Rows(i).Visible = False
             Next
             i = 0
             For j = 0 To DtvChapas.Rows.Count - 1
