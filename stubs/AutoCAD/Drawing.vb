@@ -161,6 +161,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 End Select
                 If e Is Nothing Then Continue For
                 e.Layer = f(0)
+                Dim id = ms.AppendEntity(e)
+                If pick Then Picked.Add(id)
                 Dim xd As New List(Of TypedValue)
                 For Each kv In f.Skip(n).Where(Function(s) s.Contains("="))
                     Dim k = kv.Substring(0, kv.IndexOf("=")), v = kv.Substring(k.Length + 1), code As Short
@@ -175,8 +177,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                     End If
                 Next
                 If xd.Count > 0 Then e.XData = New ResultBuffer(xd.ToArray())
-                Dim id = ms.AppendEntity(e)
-                If pick Then Picked.Add(id)
             Next
         End Sub
 
