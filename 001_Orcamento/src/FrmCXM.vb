@@ -5,11 +5,13 @@ Public Class FrmCXM
     Public peca As Integer
 
     Private Sub btnLaterais_Click(sender As Object, e As EventArgs) Handles btnLaterais.Click
+        Me.DialogResult = Windows.Forms.DialogResult.OK
         peca = 0
         Me.Hide()
     End Sub
 
     Private Sub btnPrateleiras_Click(sender As Object, e As EventArgs) Handles btnPrateleiras.Click
+        Me.DialogResult = Windows.Forms.DialogResult.OK
         peca = 1
         Me.Hide()
     End Sub

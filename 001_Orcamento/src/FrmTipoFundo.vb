@@ -6,12 +6,14 @@ Public Class FrmTipoFundo
     Public shfrm As Boolean
 
     Private Sub btnTotal_Click(sender As Object, e As EventArgs) Handles btnTotal.Click
+        Me.DialogResult = Windows.Forms.DialogResult.OK
         tfgv = 0
         shfrm = True
         Me.Hide()
     End Sub
 
     Private Sub btnInterna_Click(sender As Object, e As EventArgs) Handles btnInterna.Click
+        Me.DialogResult = Windows.Forms.DialogResult.OK
         tfgv = 1
         shfrm = True
         Me.Hide()
