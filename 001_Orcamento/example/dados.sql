@@ -3,7 +3,7 @@ INSERT INTO TabelasAjusteTipoPeca (TabelaAjuste, TipoMovel, Peca) VALUES (1, 'IN
     (3, 'INF', 'cxmoldura'), (4, 'INT', 'totinternos'), (5, 'INF', 'infgavetas'), (6, 'TOT', 'totgavetas'),
     (7, 'INF', 'bases'), (8, 'TOT', 'fundo_gv'), (9, 'INF', 'fundo'), (10, 'INF', 'rodape');
 INSERT INTO Pecas (NomeTabela, Tipo, Peça, NomePeca, Material, RevestimentoExt, RevestimentoInt, FitaEsq, FitaAcima, FitaDir, FitaAbaixo, Outros)
-    VALUES ('COZINHA1', 'INF', 'lateral', 'Lateral', ' C18C ', 'R2 ', ' ', 'F2', 'F1', '', '', '1');
+    VALUES ('COZINHA1', 'INF', 'lateral', 'Lateral', ' C18C ', 'R3 ', ' ', 'F3', 'F1', '', '', '1');
 INSERT INTO Pecas (NomeTabela, Tipo, Peça, NomePeca, Material) VALUES
     ('COZINHA1', 'TOT', 'ptabrir', 'Porta de Abrir', ' C18B '), ('COZINHA1', 'TOT', 'ptbasc', 'Porta Basculante', ' C18B '),
     ('COZINHA1', 'TOT', 'gaveta', 'Frente da Gaveta', ' C18B '), ('COZINHA1', 'INF', 'prateleira', 'Prateleira', ' C18B '),

@@ -839,7 +839,7 @@ Public Class EditaMaterial
                 Dim j As Integer
 
                 j = 0
-                While j < DtvChapas.Rows.Count - 1
+                While j < DtvChapas.Rows.Count
                     Chapa = DtvChapas.Rows(j).Cells(1).Value.ToString()
                     If String.Compare(LTrim(RTrim(Chapa)), LTrim(RTrim(CodigoChapa))) = 0 Then
                         ' If the stored board is hidden by the thickness filter, no current cell
@@ -868,7 +868,7 @@ Public Class EditaMaterial
                     j = 0
                     chkExterno.Checked = True
 
-                    While j < ListBox1.Items.Count - 1
+                    While j < ListBox1.Items.Count
 
                         ' Each item is selected in turn to read its code. When nothing matches,
                         ' the last item visited stays selected.
@@ -894,7 +894,7 @@ Public Class EditaMaterial
                 Else
                     j = 0
                     chkInterno.Checked = True
-                    While j < ListBox2.Items.Count - 1
+                    While j < ListBox2.Items.Count
 
                         ListBox2.SetSelected(j, True)
                         Chapa = ListBox2.SelectedValue
@@ -921,7 +921,7 @@ Public Class EditaMaterial
                     j = 0
                     chkEsquerda.Checked = True
 
-                    While j < Cbf3.Items.Count - 1
+                    While j < Cbf3.Items.Count
 
                         Cbf3.SelectedIndex = j
                         Chapa = Cbf3.SelectedValue
@@ -950,7 +950,7 @@ Public Class EditaMaterial
                     j = 0
                     chkAcima.Checked = True
 
-                    While j < Cbf1.Items.Count - 1
+                    While j < Cbf1.Items.Count
 
                         Cbf1.SelectedIndex = j
                         Chapa = Cbf1.SelectedValue
@@ -979,7 +979,7 @@ Public Class EditaMaterial
                     j = 0
                     chkDireita.Checked = True
 
-                    While j < Cbf4.Items.Count - 1
+                    While j < Cbf4.Items.Count
 
                         Cbf4.SelectedIndex = j
                         Chapa = Cbf4.SelectedValue
@@ -1006,7 +1006,7 @@ Public Class EditaMaterial
                     j = 0
                     chkAbaixo.Checked = True
 
-                    While j < Cbf2.Items.Count - 1
+                    While j < Cbf2.Items.Count
                         Cbf2.SelectedIndex = j
                         Chapa = Cbf2.SelectedValue
 

@@ -127,7 +127,7 @@ End Class
         Assert.Equal("C18C", [Get](f, Function() g.CurrentRow.Cells(1).Value))
         Assert.Equal("C18B,C18C,C18P", [Get](f, Function() String.Join(",", CType(g.Rows, IEnumerable).Cast(Of DataGridViewRow).Where(Function(r) r.Visible).Select(Function(r) r.Cells(1).Value))))
         Assert.Equal("1,4", [Get](f, Function() g.Rows(0).Cells(0).Value.Width & "," & g.Rows(1).Cells(0).Value.Width))
-        Assert.Equal("True R2|False|True F2|True F1|False|False", [Get](f, Function() Ctl(f, "chkExterno").Checked & " " & Ctl(f, "ListBox1").SelectedValue & "|" & Ctl(f, "chkInterno").Checked & "|" &
+        Assert.Equal("True R3|False|True F3|True F1|False|False", [Get](f, Function() Ctl(f, "chkExterno").Checked & " " & Ctl(f, "ListBox1").SelectedValue & "|" & Ctl(f, "chkInterno").Checked & "|" &
             Ctl(f, "chkEsquerda").Checked & " " & Ctl(f, "Cbf3").SelectedValue & "|" & Ctl(f, "chkAcima").Checked & " " & Ctl(f, "Cbf1").SelectedValue & "|" & Ctl(f, "chkDireita").Checked & "|" & Ctl(f, "chkAbaixo").Checked))
         Assert.Equal("True 1: O1 2", [Get](f, Function() Ctl(f, "chkOutros").Checked & " " & Ctl(f, "DtvOutros").Rows.Count & ":" & Ctl(f, "DtvOutros").Rows(0).Cells(0).Value & " " & Ctl(f, "DtvOutros").Rows(0).Cells(3).Value))
         UI.Click(f, "Sair")
@@ -185,7 +185,7 @@ End Class
         UI.Click(f, "Grave Alteração")
         Ended()
         Dim r = Piece("INF", "lateral")
-        Assert.Equal(" C18B |R2 |R3 |F2|F1||F3|1", String.Join("|", {"Material", "RevestimentoExt", "RevestimentoInt", "FitaEsq", "FitaAcima", "FitaDir", "FitaAbaixo", "Outros"}.Select(Function(c) r(c))))
+        Assert.Equal(" C18B |R3 |R3 |F3|F1||F3|1", String.Join("|", {"Material", "RevestimentoExt", "RevestimentoInt", "FitaEsq", "FitaAcima", "FitaDir", "FitaAbaixo", "Outros"}.Select(Function(c) r(c))))
         Dim o = Sql("SELECT Codigo, Quantidade, ValorTotal FROM OutrosEscolhidosTabelas").Rows
         Assert.Equal(" O1 2 25", o(0)(0) & " " & o(0)(1) & " " & o(0)(2))
         Assert.Equal(1, o.Count)
@@ -240,7 +240,7 @@ End Class
     End Sub
 
     ' Job board pick: the four edge combos take the board's edge code when Fitas has it.
-    <Theory, InlineData(1, "F2,F2,F2,F2"), InlineData(3, "F1,F1,F2,F1")>
+    <Theory, InlineData(1, "F2,F2,F2,F2"), InlineData(3, "F1,F1,F3,F1")>
     Sub ClickingABoardSetsTheEdgeCombos(row As Integer, edges As String)
         Run("1")
         Dim f = Editor(), g = Ctl(f, "DtvChapas")
