@@ -1,51 +1,19 @@
 Imports System.Data.SqlClient
 Imports System.Diagnostics
 Imports System.IO
-Imports System.Net.Sockets
-Imports System.Runtime.InteropServices
 Imports System.Threading
 Imports Orcamento
 Imports Xunit
 
-' Starts the SQL Server stand-in (holding /tmp/port1433.lock) with the schema and the example data.
 Public Class SqlFixture
-    Implements IDisposable
-    Public Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", ".."))
+    Inherits SqlServerFixture
     Public Shared ReadOnly Ex As String = Path.Combine(Root, "001_Orcamento", "example")
     Public Const Conn = "Data Source=(local); Initial Catalog=C:\ORCAMENTO\Orcamento.mdf;Integrated Security=True"
-    Private ReadOnly lock As FileStream, server As Process
-
-    <DllImport("libc", SetLastError:=True)> Private Shared Function flock(fd As Integer, op As Integer) As Integer
-    End Function
 
     Public Sub New()
-        lock = New FileStream("/tmp/port1433.lock", FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
-        flock(CInt(lock.SafeFileHandle.DangerousGetHandle()), 2)
-        Dim db = Path.Combine(Path.GetTempPath(), "orc001-" & Process.GetCurrentProcess().Id & ".db")
-        File.Delete(db)
-        server = Process.Start(New ProcessStartInfo("mono", String.Join(" ", {Q(Path.Combine(Root, "stubs", "SqlServer", "bin", "SqlServer.exe")), Q(db),
-            Q(Path.Combine(Root, "001_Orcamento", "src", "Orcamento.sql")), Q(Path.Combine(Ex, "dados.sql"))})) With {.UseShellExecute = False})
-        For i = 1 To 100
-            Try
-                Using c As New TcpClient("127.0.0.1", 1433)
-                End Using
-                Exit For
-            Catch e As SocketException
-                Thread.Sleep(200)
-            End Try
-        Next
+        MyBase.New("001_Orcamento")
         Environment.CurrentDirectory = Root
         File.Copy(Path.Combine(Ex, "cynevextemp.txt"), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "cynevextemp.txt"), True)
-    End Sub
-
-    Private Shared Function Q(s As String) As String
-        Return """" & s & """"
-    End Function
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If Not server.HasExited Then server.Kill()
-        server.WaitForExit(5000)
-        lock.Dispose()
     End Sub
 End Class
 

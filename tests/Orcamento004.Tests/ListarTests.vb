@@ -2,45 +2,17 @@ Imports System.Data.SqlClient
 Imports System.Diagnostics
 Imports System.IO
 Imports System.Linq
-Imports System.Net.Sockets
-Imports System.Runtime.InteropServices
 Imports System.Threading
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Orcamento
 Imports Xunit
 
-' Starts the SQL Server stand-in (holding /tmp/port1433.lock) with 004's schema and the example data.
 Public Class SqlFixture
-    Implements IDisposable
-    Public Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", ".."))
+    Inherits SqlServerFixture
     Public Shared ReadOnly Ex As String = Path.Combine(Root, "004_Orcamento", "example")
-    Private ReadOnly lock As FileStream, server As Process
-
-    <DllImport("libc", SetLastError:=True)> Private Shared Function flock(fd As Integer, op As Integer) As Integer
-    End Function
 
     Public Sub New()
-        lock = New FileStream("/tmp/port1433.lock", FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
-        flock(CInt(lock.SafeFileHandle.DangerousGetHandle()), 2)
-        Dim db = Path.Combine(Path.GetTempPath(), "orc004-" & Process.GetCurrentProcess().Id & ".db")
-        File.Delete(db)
-        server = Process.Start(New ProcessStartInfo("mono", String.Join(" ", {Path.Combine(Root, "stubs", "SqlServer", "bin", "SqlServer.exe"), db,
-            Path.Combine(Root, "004_Orcamento", "src", "Orcamento.sql"), Path.Combine(Ex, "dados.sql")}.Select(Function(s) """" & s & """"))) With {.UseShellExecute = False})
-        For i = 1 To 100
-            Try
-                Using c As New TcpClient("127.0.0.1", 1433)
-                End Using
-                Exit For
-            Catch e As SocketException
-                Thread.Sleep(200)
-            End Try
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If Not server.HasExited Then server.Kill()
-        server.WaitForExit(5000)
-        lock.Dispose()
+        MyBase.New("004_Orcamento")
     End Sub
 End Class
 
