@@ -173,9 +173,9 @@ Public Class ListarEntidades
                         For Each tv2d In resbuf2d
                             If TypeOf tv2d.Value Is String Then
                                 If tv2d.TypeCode = 1001 And tv2d.Value = "DOMUS" Then
-                                    ' descontar is a method-level flag. It is cleared only after a
-                                    ' listed type is handled, so it can stay set into later values
-                                    ' and later entities.
+                                    ' descontar is a method-level flag. It is cleared after a listed
+                                    ' type is handled and at the end of each entity, so it can stay
+                                    ' set into later values of the same entity only.
                                     descontar = True
                                 End If
                                 If tv2d.TypeCode = 1000 And descontar = True Then
@@ -405,10 +405,11 @@ Public Class ListarEntidades
                     End If
 
                 End If
-' Both skip paths land here. Only cancelar, Handle and Layer are reset per entity. descontar and
-' tampo keep their values.
+' Both skip paths land here. Only cancelar, descontar, Handle and Layer are reset per entity. tampo
+' keeps its value.
 Proximo:
                 cancelar = False
+                descontar = False
                 Handle = Nothing
                 Layer = Nothing
             Next
@@ -466,7 +467,7 @@ Proximo:
                         trs.GetObject(acBlkTb(BlockTableRecord.ModelSpace), _
                                     OpenMode.ForRead)
                     Dim acBlkTbl As DBDictionary = _
-                        trs.GetObject(db.GroupDictionaryId, OpenMode.ForWrite)
+                        trs.GetObject(db.GroupDictionaryId, OpenMode.ForRead)
                     Dim acRecGroup As Group = _
                         New Group(Nomemovel, True)
                     acBlkTbl.UpgradeOpen()
@@ -590,9 +591,12 @@ Proximo:
                                     Dim alignmentShift As Autodesk.AutoCAD.Geometry.Point3d = _
                                         Autodesk.AutoCAD.Geometry.Point3d.Origin
                                     ' A selected MText takes the module name as its whole content.
+                                    ' It is already in the drawing, so only a new one is appended.
                                     mtexto.Contents = Nomemovel
-                                    Dim idTexto As ObjectId = SelEnt.AppendEntity(mtexto)
-                                    trs.AddNewlyCreatedDBObject(mtexto, True)
+                                    If mtexto.ObjectId.IsNull Then
+                                        Dim idTexto As ObjectId = SelEnt.AppendEntity(mtexto)
+                                        trs.AddNewlyCreatedDBObject(mtexto, True)
+                                    End If
                                 End If
                             End If
                             opt = opt + 1

@@ -119,6 +119,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Sub New(o As DBObject)
             Obj = o
         End Sub
+        Public ReadOnly Property IsNull As Boolean
+            Get
+                Return Obj Is Nothing
+            End Get
+        End Property
     End Structure
 
     Public Class ObjectIdCollection
@@ -148,6 +153,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             CurrentSpaceId = Add(ms)
             GroupDictionaryId = Add(New DBDictionary)
             bt.Ids(BlockTableRecord.ModelSpace) = CurrentSpaceId
+            ms.IsWriteEnabled = True
             For Each line In IO.File.ReadAllLines(path)
                 Dim t = line.Trim(), pick = t.StartsWith("*")
                 If pick Then t = t.Substring(1)
@@ -178,6 +184,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Next
                 If xd.Count > 0 Then e.XData = New ResultBuffer(xd.ToArray())
             Next
+            ms.IsWriteEnabled = False
         End Sub
 
         Private Shared Function Pt(s As String) As Point3d
@@ -203,10 +210,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
     End Class
 
-    ' Objects are changed in place; a transaction hands them out (open modes are not tracked).
+    ' Objects are changed in place; a transaction hands them out, and one opened for write (or upgraded)
+    ' stays so until the transaction that opened it ends.
     Public Class Transaction
         Implements IDisposable
+        Private ReadOnly opened As New List(Of KeyValuePair(Of DBObject, Boolean))
         Public Function GetObject(id As ObjectId, mode As OpenMode) As DBObject
+            opened.Add(New KeyValuePair(Of DBObject, Boolean)(id.Obj, id.Obj.IsWriteEnabled))
+            If mode = OpenMode.ForWrite Then id.Obj.IsWriteEnabled = True
             Return id.Obj
         End Function
         Public Sub AddNewlyCreatedDBObject(obj As DBObject, add As Boolean)
@@ -214,6 +225,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Sub Commit()
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
+            For i = opened.Count - 1 To 0 Step -1
+                opened(i).Key.IsWriteEnabled = opened(i).Value
+            Next
         End Sub
     End Class
 
@@ -239,6 +253,15 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
         Private _Handle As Handle
+        Public Property IsWriteEnabled As Boolean
+            Get
+                Return _IsWriteEnabled
+            End Get
+            Friend Set(value As Boolean)
+                _IsWriteEnabled = value
+            End Set
+        End Property
+        Private _IsWriteEnabled As Boolean
 
         ' Setting XData replaces the data of each application it names (1001) and keeps the others'.
         Public Property XData As ResultBuffer
@@ -265,7 +288,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return Reactors
         End Function
 
+        ' As AutoCAD: an object already open for write can't be upgraded.
         Public Sub UpgradeOpen()
+            If IsWriteEnabled Then Throw New Global.Autodesk.AutoCAD.Runtime.Exception("eWasOpenForWrite")
+            IsWriteEnabled = True
         End Sub
     End Class
 
@@ -311,11 +337,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Const ModelSpace As String = "*Model_Space"
         Private ReadOnly ids As New List(Of ObjectId)
 
-        ' An entity already in this record keeps its place.
+        ' As AutoCAD: the record must be open for write and the entity not yet in the drawing.
         Public Function AppendEntity(ent As Entity) As ObjectId
-            Dim id = Db.Add(ent)
-            If Not ids.Contains(id) Then ids.Add(id)
-            Return id
+            If Not IsWriteEnabled Then Throw New Global.Autodesk.AutoCAD.Runtime.Exception("eNotOpenForWrite")
+            If ent.Db IsNot Nothing Then Throw New Global.Autodesk.AutoCAD.Runtime.Exception("eAlreadyInDb")
+            ids.Add(Db.Add(ent))
+            Return ent.ObjectId
         End Function
 
         Public Function GetEnumerator() As IEnumerator(Of ObjectId) Implements IEnumerable(Of ObjectId).GetEnumerator
@@ -342,6 +369,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         ' A group takes the key as its name.
         Public Function SetAt(key As String, value As DBObject) As ObjectId
+            If Not IsWriteEnabled Then Throw New Global.Autodesk.AutoCAD.Runtime.Exception("eNotOpenForWrite")
             entries(key) = Db.Add(value)
             If TypeOf value Is Group Then DirectCast(value, Group).Name = key
             Return value.ObjectId
