@@ -93,8 +93,8 @@ Public Class mate
 
             Dim arquivo As String
             arquivo = ListBox3.SelectedItem
-            If System.IO.File.Exists(arquivo.ToLower) Then
-                If String.Compare(LCase((arquivo.ToLower.Substring(0, arquivo.ToLower.Length - (arquivo.ToLower.Length - LCase(Environ("USERPROFILE")).Length)))), LCase(Environ("USERPROFILE"))) = 0 Then
+            If arquivo IsNot Nothing AndAlso System.IO.File.Exists(arquivo.ToLower) Then
+                If arquivo.ToLower.StartsWith(LCase(Environ("USERPROFILE"))) Then
                     PictureBox1.Image = Bitmap.FromFile(arquivo.ToLower)
                     Label2.Text = ("Localizado na Nuvem")
                 Else
@@ -106,7 +106,7 @@ Public Class mate
                 PictureBox1.Image = Nothing
             End If
             UltimaSelec = ListBox1.SelectedIndex
-
+            .Close()
         End With
 
 
@@ -153,6 +153,7 @@ Public Class mate
                 fname = fname & line & Environment.NewLine
             End If
         End While
+        F2.Close()
         s = -1
 
         path2 = pastadomus & "passo.txt"
@@ -160,7 +161,7 @@ Public Class mate
         FSO21 = CreateObject("Scripting.FileSystemObject")
         F21 = FSO21.CreateTextFile(path2, True)
         ' Every stored path is lower-cased, matching the lower-cased lookups used when reading.
-        F21.WriteLine(fname.ToLower)
+        F21.Write(fname.ToLower)
         F21.Close()
         carregainicio()
     End Sub
@@ -212,6 +213,7 @@ Public Class mate
             End If
             UltimaSelec = ""
             UltimaSelec = ListBox1.SelectedIndex
+            .Close()
         End With
     End Sub
 End Class
@@ -240,5 +242,6 @@ Public Class materiais
         chamaMate11()
         Dim a As New mate
         a.ShowDialog()
+        a.Dispose()
     End Sub
 End Class

@@ -38,6 +38,10 @@ Public Class TextStream
         writer.WriteLine(text)
     End Sub
 
+    Public Sub Write(text As String)
+        writer.Write(text)
+    End Sub
+
     Public Sub Close()
         If reader IsNot Nothing Then reader.Close() Else writer.Close()
     End Sub

@@ -10,16 +10,18 @@ Public Class TrtTests
     Shared ReadOnly bin As String = Path.GetDirectoryName(GetType(mate).Assembly.Location) & "/"
     Shared ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "textest") & "/"
     Shared ReadOnly passo As String = bin & "passo.txt"
-    Shared ReadOnly lines As String() = {dir & "madeira.png", dir & "falta.png", dir & "home/nuvem.png"}
+    ' The user profile's path is longer than the other textures' paths.
+    Shared ReadOnly perfil As String = dir & "perfil-do-usuario-na-nuvem"
+    Shared ReadOnly lines As String() = {dir & "madeira.png", dir & "falta.png", perfil & "/nuvem.png"}
 
     Public Sub New()
-        Directory.CreateDirectory(dir & "home")
-        For Each f In {dir & "madeira.png", dir & "home/nuvem.png", dir & "nova.png"}
+        Directory.CreateDirectory(perfil)
+        For Each f In {dir & "madeira.png", perfil & "/nuvem.png", dir & "nova.png"}
             Using b As New Bitmap(2, 2)
                 b.Save(f, Imaging.ImageFormat.Png)
             End Using
         Next
-        Environment.SetEnvironmentVariable("USERPROFILE", dir & "home")
+        Environment.SetEnvironmentVariable("USERPROFILE", perfil)
         File.WriteAllLines(bin & "materiaisprojeto.txt", {"MDF Carvalho", "Granito", "Laca"})
         File.WriteAllLines(passo, lines)
     End Sub
@@ -66,11 +68,18 @@ Public Class TrtTests
         UI.Click(d, "Open")
         UI.Click(t, button)
         Dim s = Selecao(f)
+        Assert.Equal(0, Abertos(passo))
         UI.Click(f, "Finalizar")
         Assert.True(run.Wait(20000))
         Console.SetError(old)
         err = w.ToString() & "rc=" & run.Result
         Return s
+    End Function
+
+    ' How many of this process's open files are file (from /proc/self/fd).
+    Private Shared Function Abertos(file As String) As Integer
+        Dim p = Process.Start(New ProcessStartInfo("ls", "-l /proc/" & Process.GetCurrentProcess().Id & "/fd") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Return p.StandardOutput.ReadToEnd().Split(vbLf).Count(Function(l) l.EndsWith(" -> " & file))
     End Function
 
     Private Shared Function Find(Of T As Control)(c As Control, ok As Func(Of T, Boolean)) As T
@@ -90,6 +99,7 @@ Public Class TrtTests
         Assert.Equal("0|" & lines(0) & "|True", Selecao(f))
         Assert.Equal("1|Não existe arquivo de texturas!|False", Selecao(f, 1))
         Assert.Equal("2|Localizado na Nuvem|True", Selecao(f, 2))
+        Assert.Equal(0, Abertos(passo))
         UI.Click(f, "Finalizar")
         Assert.True(run.Wait(20000))
         Assert.Equal(0, run.Result)
@@ -99,7 +109,7 @@ Public Class TrtTests
     Public Sub TrocarTexturaReescreveALinhaEChamaMate2()
         Dim err As String = Nothing
         Assert.Equal("1|" & dir & "nova.png|True", Troca(Drawing("c:MATE11", "c:MATE2"), dir & "nova.png", "OK", err))
-        Assert.Equal({lines(0), dir & "nova.png", lines(2), ""}, File.ReadAllLines(passo))
+        Assert.Equal({lines(0), dir & "nova.png", lines(2)}, File.ReadAllLines(passo))
         Assert.Equal("rc=0", err)
         Troca(Drawing("c:MATE11"), dir & "nova.png", "OK", err)
         Assert.Contains("Something wrong", err)
