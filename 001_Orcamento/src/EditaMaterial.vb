@@ -94,14 +94,14 @@ Public Class EditaMaterial
         Dim cmd As DbCommand
         Dim dtr As DbDataReader = Nothing
         cmd = conexão.CreateCommand()
-        Dim stCmd As String = "SELECT * FROM Pecas"
+        Dim stCmd As String = "SELECT * FROM [" & Replace(nome, "]", "]]") & "]"
         cmd.CommandText = stCmd
 
         Try
             dtr = cmd.ExecuteReader()
             dtr.Read()
             testaTabela = True
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As System.Exception
             MessageBox.Show(ex.Message)
             testaTabela = False
             MsgBox("Tabela não existe")
@@ -109,7 +109,7 @@ Public Class EditaMaterial
         End Try
 
         ' Clean up.
-        dtr.Close()
+        If dtr IsNot Nothing Then dtr.Close()
 
     End Function
     ''' <summary>
@@ -680,6 +680,8 @@ Public Class EditaMaterial
 
                     If frm.DialogResult = Windows.Forms.DialogResult.Cancel Then
                         Me.DialogResult = Windows.Forms.DialogResult.Abort
+                        Me.Close()
+                        Exit Sub
                     End If
 
                     If gaveta = 1 Then
@@ -1047,7 +1049,10 @@ Public Class EditaMaterial
                             DtvOutros.Enabled = True
 
                             ' In VB an empty string equals Nothing, so a DBNull cell leaves the
-                            ' value from the previous item in place.
+                            ' item without a fixing type and with zero distances.
+                            tipofixacao = Nothing
+                            distancia1 = 0
+                            distancia2 = 0
                             If row(10).ToString <> Nothing Then
                                 tipofixacao = row(10).ToString
                             End If
@@ -1105,9 +1110,9 @@ Public Class EditaMaterial
         dr.Fill(ds, "Outros")
         cont = ds.Tables("Outros").Rows.Count
 
-        ' IsNumeric also accepts decimal text. The grid shows the quantity with N0, and the save
+        ' Only whole numbers are accepted. The grid shows the quantity with N0, and the save
         ' converts it to Integer.
-        If IsNumeric(teste) Then
+        If Integer.TryParse(teste, Nothing) Then
 
             ' One grid row is added for each Outros row whose code equals the selection. Adding
             ' the same item twice gives two rows, and both are saved.
@@ -1183,6 +1188,7 @@ Public Class EditaMaterial
 
 
     Private Sub Button2_Click(sender As System.Object, e As System.EventArgs) Handles Button2.Click
+        If DtvOutros.CurrentRow Is Nothing Then Exit Sub
         Dim select_rowindex As Integer = DtvOutros.CurrentRow.Index
         DtvOutros.Rows.RemoveAt(select_rowindex)
     End Sub

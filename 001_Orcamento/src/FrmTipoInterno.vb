@@ -31,6 +31,7 @@ Public Class FrmTipoInterno
     End Sub
 
     Private Sub btnSapateira_Click(sender As Object, e As EventArgs) Handles btnSapateira.Click
+        Me.DialogResult = Windows.Forms.DialogResult.OK
         intpeca = 3
         Me.Hide()
     End Sub

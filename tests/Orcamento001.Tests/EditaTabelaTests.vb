@@ -89,6 +89,8 @@ End Class
     End Function
     ' Job EditaTabela: the editor opens on the drawing's piece with its stored materials.
     <Fact> Sub EditaTabelaOpensThePieceWithItsMaterials()
+        ' A second extra item without fixing type or distances.
+        Sql("INSERT INTO OutrosEscolhidosTabelas (NomeTabela, Codigo, TipoMovel, Descricao, Peca, Valor, Quantidade) VALUES ('COZINHA1', ' O2', 'INF', 'Puxador', 'lateral', 20, 1)")
         Run("1")
         Dim f = Editor(), g = Ctl(f, "DtvChapas")
         Assert.Equal("COZINHA1|INF|Lateral|18", [Get](f, Function() String.Join("|", {"txtTabela", "txtTipo", "txtPeca", "txtEspessura"}.Select(Function(n) Ctl(f, n).Text))))
@@ -97,7 +99,7 @@ End Class
         Assert.Equal("1,4", [Get](f, Function() g.Rows(0).Cells(0).Value.Width & "," & g.Rows(1).Cells(0).Value.Width))
         Assert.Equal("True R3|False|True F3|True F1|False|False", [Get](f, Function() Ctl(f, "chkExterno").Checked & " " & Ctl(f, "ListBox1").SelectedValue & "|" & Ctl(f, "chkInterno").Checked & "|" &
             Ctl(f, "chkEsquerda").Checked & " " & Ctl(f, "Cbf3").SelectedValue & "|" & Ctl(f, "chkAcima").Checked & " " & Ctl(f, "Cbf1").SelectedValue & "|" & Ctl(f, "chkDireita").Checked & "|" & Ctl(f, "chkAbaixo").Checked))
-        Assert.Equal("True 1: O1 2", [Get](f, Function() Ctl(f, "chkOutros").Checked & " " & Ctl(f, "DtvOutros").Rows.Count & ":" & Ctl(f, "DtvOutros").Rows(0).Cells(0).Value & " " & Ctl(f, "DtvOutros").Rows(0).Cells(3).Value))
+        Assert.Equal("True 2: O1 2 NENHUM 0 0| O2 1  0 0", [Get](f, Function() Ctl(f, "chkOutros").Checked & " " & Ctl(f, "DtvOutros").Rows.Count & ":" & String.Join("|", CType(Ctl(f, "DtvOutros").Rows, IEnumerable).Cast(Of DataGridViewRow).Select(Function(r) String.Join(" ", {0, 3, 4, 5, 6}.Select(Function(c) r.Cells(c).Value))))))
         UI.Click(f, "Sair")
         Ended()
     End Sub
@@ -203,6 +205,10 @@ End Class
         f.Invoke(Sub() g.CurrentCell = g(0, 0))
         UI.Click(f, "Deletar")
         Assert.Equal("1 O2", [Get](f, Function() g.Rows.Count & " " & g.Rows(0).Cells(0).Value))
+        ' Deletar on the emptied grid does nothing (Invoke lets the click's exception out).
+        UI.Click(f, "Deletar")
+        f.Invoke(Sub() Ctl(f, "Button2").PerformClick())
+        Assert.Equal(0, [Get](f, Function() g.Rows.Count))
         UI.Click(f, "Sair")
         Ended()
     End Sub
