@@ -7,8 +7,8 @@ Public Class Form1
     'CONFIGURACOES DO SERVIDOR DE ATUALIZACAO
     Dim updateServer As String = My.Settings.updateServer
     Dim updateFileName As String = My.Settings.updateFileName
-    Dim updateUserName As String = "FTP_USERNAME_PLACEHOLDER"
-    Dim updatePassword As String = "FTP_PASSWORD_PLACEHOLDER"
+    Dim updateUserName As String = My.Settings.updateUserName
+    Dim updatePassword As String = My.Settings.updatePassword
 
     Dim msgboxTitle As String = "Atualização do CyneVex"
     Dim connTimeout As Integer = 8000
@@ -25,7 +25,8 @@ Public Class Form1
 
 
 
-    Private Function GetVersionDate(ByVal Version As DateTime) As Boolean
+    'GRAVA A DATA SÓ QUANDO Grava (DEPOIS DE UM DOWNLOAD COMPLETO)
+    Private Function GetVersionDate(ByVal Version As DateTime, Optional ByVal Grava As Boolean = False) As Boolean
         Dim haveversion As Boolean = False
         Try
             If File.Exists(MyApp) Then
@@ -35,15 +36,19 @@ Public Class Form1
                 sr.Close()
                 If LocalDate > ServerDate Then
                     haveversion = True
-                    Dim sw As New StreamWriter(MyApp)
-                    sw.WriteLine(LocalDate)
-                    sw.Close()
+                    If Grava Then
+                        Dim sw As New StreamWriter(MyApp)
+                        sw.WriteLine(LocalDate)
+                        sw.Close()
+                    End If
                 End If
             Else
                 haveversion = True
-                Dim sw As New StreamWriter(MyApp)
-                sw.WriteLine(Version)
-                sw.Close()
+                If Grava Then
+                    Dim sw As New StreamWriter(MyApp)
+                    sw.WriteLine(Version)
+                    sw.Close()
+                End If
             End If
         Catch ex As Exception
             MsgBox("Erro ao ler data do arquivo!", MsgBoxStyle.Critical)
@@ -137,6 +142,12 @@ Public Class Form1
                     Application.DoEvents()
                     Dim procs As Process()
                     procs = Process.GetProcessesByName("acad")
+                    'O AUTOCAD ABERTO SÓ É FECHADO DEPOIS DO AVISO PARA SALVAR OS DESENHOS
+                    If procs.Length > 0 AndAlso MessageBox.Show("O AutoCAD será fechado para a atualização." & vbCrLf & vbCrLf & _
+                        "Salve seus desenhos antes de continuar.", msgboxTitle, _
+                        MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) <> Windows.Forms.DialogResult.OK Then
+                        Exit Sub
+                    End If
                     Dim proc As Process
                     For Each proc In procs
                         proc.Kill()
@@ -152,6 +163,9 @@ Public Class Form1
 
 
                     FrmDownload.Download()
+                    If FrmDownload.DialogResult = Windows.Forms.DialogResult.OK Then
+                        GetVersionDate(DateFile, True)
+                    End If
 
 
                 End If

@@ -30,6 +30,7 @@ Public Class FrmDownload
             MessageBox.Show("Download feito com sucesso !", _
             "Download de Atualização", _
             MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Me.DialogResult = Windows.Forms.DialogResult.OK
             Me.Hide()
 
             ' Executa o arquivo baixado 
@@ -110,6 +111,7 @@ Public Class FrmDownload
         ' Contará os blocos de 0 a 5 
         ' Então calculará a velocidade 
         Dim cursecnt As Integer = 0
+        Dim falhou As Boolean = False
 
         Do
             ' Se o download foi cancelado saímos 
@@ -123,15 +125,20 @@ Public Class FrmDownload
             ' Prepara o buffer do próximo bloco 
             Dim bytes As Byte() = New Byte(4095) {}
 
-            ' Lê até 4096 bytes do fluxo 
-            bytesread = response.GetResponseStream.Read(bytes, _
-                0, 4096)
+            ' Lê até 4096 bytes do fluxo; uma falha na leitura cancela o download 
+            Try
+                bytesread = response.GetResponseStream.Read(bytes, _
+                    0, 4096)
+            Catch ex As Exception
+                falhou = True
+                Exit Do
+            End Try
 
             ' Agora vamos computar os bytes 
             totalread += bytesread
 
-            ' E a percentagem 
-            percent = Math.Round(totalread _
+            ' E a percentagem (sem tamanho conhecido fica em 0) 
+            If filesize > 0 Then percent = Math.Round(totalread _
                           / filesize * 100)
 
             ' Chamada pelo delegate 
@@ -161,6 +168,8 @@ Public Class FrmDownload
                 cursecnt = 0
             End If
         Loop
+        ' Um fluxo que termina antes do tamanho informado também é uma falha 
+        If filesize > 0 AndAlso totalread < filesize Then falhou = True
 
 
         ' Fecha os fluxos 
@@ -169,8 +178,8 @@ Public Class FrmDownload
 
         ' Faz a chamada do callback 
         ' se foi cancelado ou não 
-        If BackgroundWorker1.CancellationPending Then
-            ' Se foi cancelado removemos o arquivo 
+        If falhou OrElse BackgroundWorker1.CancellationPending Then
+            ' Se falhou ou foi cancelado removemos o arquivo 
             File.Delete(LocalSave)
             Dim callback As New DownloadCompletoSafe(AddressOf DownloadComplete)
             Me.Invoke(callback, True)

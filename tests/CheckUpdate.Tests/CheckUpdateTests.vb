@@ -59,13 +59,33 @@ Public Class CheckUpdateTests
         Assert.Contains("Atualização do CyneVex", Press("No"))
         Ends(p)
         Assert.Null(Bytes(dir & "/atualizacynevexm.exe"))
-        Assert.NotNull(Bytes(dir & "/CheckUpdate.txt"))
+        Assert.Null(Bytes(dir & "/CheckUpdate.txt"))
+        ' Asked again; with AutoCAD open, Cancel on the warning leaves it open and downloads nothing.
+        Dim acad = s.Acad()
+        Try
+            p = s.Run(dir)
+            Press("Yes")
+            Press("Cancel")
+            Ends(p)
+            Assert.False(acad.HasExited)
+        Finally
+            acad.Kill()
+        End Try
+        Assert.Null(Bytes(dir & "/atualizacynevexm.exe"))
+        Assert.Null(Bytes(dir & "/CheckUpdate.txt"))
     End Sub
 
     <Fact> Sub Download_SavesTheServerFileBesideTheProgramAndStartsIt()
         Dim dir = s.Install("cynevex16m")
+        Dim acad = s.Acad()
         Dim p = s.Run(dir)
         Press("Yes")
+        Try
+            Assert.Contains("Cancel", Press("OK"))
+            Assert.True(acad.WaitForExit(10000))
+        Finally
+            If Not acad.HasExited Then acad.Kill()
+        End Try
         Dim shown = Press("OK")
         Assert.Contains("Download de Atualização", shown)
         Assert.Contains("Fazendo download da atualização...", shown)
@@ -79,6 +99,21 @@ Public Class CheckUpdateTests
         Assert.Contains("atualizacynevexm.exe", IO.File.ReadAllText(log))
     End Sub
 
+    ' A reply without a length gives the whole file; a connection dropped midway cancels the download.
+    <Theory, InlineData("HTTP/1.0 200 OK", 1, "Download de Atualização"), InlineData("HTTP/1.1 200 OK{0}Content-Length: {1}", 2, "Abortado")>
+    Sub Download_LengthUnknownOrConnectionDropped(head As String, part As Integer, title As String)
+        Dim dir = s.Install("cynevex16m"), cfg = dir & "/CheckUpdate.exe.config"
+        Dim file = IO.File.ReadAllBytes(s.ServerFile("marceneiro"))
+        Dim port = Servers.ServeOnce(String.Format(head, vbCrLf, file.Length), file.Take(file.Length \ part).ToArray())
+        IO.File.WriteAllText(cfg, IO.File.ReadAllText(cfg).Replace($":{s.Http}/", $":{port}/"))
+        Dim p = s.Run(dir)
+        Press("Yes")
+        Assert.Contains(title, Press("OK"))
+        Ends(p)
+        Assert.Equal(If(part = 1, file, Nothing), Bytes(dir & "/atualizacynevexm.exe"))
+        Assert.Equal(part = 1, Bytes(dir & "/CheckUpdate.txt") IsNot Nothing)
+    End Sub
+
     <Fact> Sub Download_FileMissingOnTheHttpServer_ShowsTheErrorThenCancelled()
         Dim dir = s.Install("cynevex16m")
         Dim cfg = dir & "/CheckUpdate.exe.config"
@@ -89,14 +124,21 @@ Public Class CheckUpdateTests
         Assert.Contains("Abortado", Press("OK"))
         Ends(p)
         Assert.Null(Bytes(dir & "/atualizacynevexm.exe"))
+        Assert.Null(Bytes(dir & "/CheckUpdate.txt"))
+    End Sub
+
+    ' Yes, then OK on the download's message: the date is kept only after a whole download.
+    Private Shared Sub Update(p As Process)
+        Press("Yes")
+        Press("OK")
+        Ends(p)
     End Sub
 
     <Fact> Sub Edition_IsTakenFromTheFolderName()
         IO.File.SetLastWriteTime(s.ServerFile("design"), New Date(2001, 6, 15, 12, 0, 0))
         Dim dir = s.Install("cynevex16d")
-        Dim p = s.Run(dir)
-        Press("No")
-        Ends(p)
+        Update(s.Run(dir))
+        Assert.NotNull(Bytes(dir & "/atualizacynevexd.exe"))
         Assert.Contains("2001", IO.File.ReadAllText(dir & "/CheckUpdate.txt"))
         dir = s.Install("cynevex16x")
         Ends(s.Run(dir))
@@ -107,17 +149,13 @@ Public Class CheckUpdateTests
         Dim f = s.ServerFile("light")
         IO.File.SetLastWriteTime(f, New Date(2002, 6, 15, 12, 0, 0))
         Dim dir = s.Install("cynevex16l")
-        Dim p = s.Run(dir)
-        Press("No")
-        Ends(p)
+        Update(s.Run(dir))
         Dim kept = IO.File.ReadAllText(dir & "/CheckUpdate.txt")
         Assert.Contains("2002", kept)
         Ends(s.Run(dir))
         Assert.Equal(kept, IO.File.ReadAllText(dir & "/CheckUpdate.txt"))
         IO.File.SetLastWriteTime(f, New Date(2003, 6, 15, 12, 0, 0))
-        p = s.Run(dir)
-        Press("No")
-        Ends(p)
+        Update(s.Run(dir))
         Assert.Contains("2003", IO.File.ReadAllText(dir & "/CheckUpdate.txt"))
     End Sub
 End Class

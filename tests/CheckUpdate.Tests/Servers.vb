@@ -53,6 +53,31 @@ Public Class Servers
         Return Process.Start(psi)
     End Function
 
+    ' A one-shot HTTP server on a free loopback port: reads a request, answers head and body, closes.
+    Public Shared Function ServeOnce(head As String, body As Byte()) As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim t As New Thread(Sub()
+                                Using c = l.AcceptTcpClient(), st = c.GetStream()
+                                    Dim r As New StreamReader(st)
+                                    Do While r.ReadLine() <> ""
+                                    Loop
+                                    Dim h = Text.Encoding.ASCII.GetBytes(head & vbCrLf & vbCrLf)
+                                    st.Write(h, 0, h.Length)
+                                    st.Write(body, 0, body.Length)
+                                End Using
+                                l.Stop()
+                            End Sub) With {.IsBackground = True}
+        t.Start()
+        Return CType(l.LocalEndpoint, IPEndPoint).Port
+    End Function
+
+    ' A process named acad (a copy of sleep), standing for an open AutoCAD.
+    Public Function Acad() As Process
+        File.Copy("/bin/sleep", Root & "/acad", True)
+        Return Start(Root & "/acad", "60")
+    End Function
+
     Public Shared Function Start(file As String, args As String) As Process
         Return Process.Start(New ProcessStartInfo(file, args) With {.UseShellExecute = False})
     End Function

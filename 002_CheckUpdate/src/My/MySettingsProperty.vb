@@ -15,6 +15,20 @@ Namespace My
                 Return CType(Me("updateFileName"), String)
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("FTP_USERNAME_PLACEHOLDER")>
+        Public ReadOnly Property updateUserName() As String
+            Get
+                Return CType(Me("updateUserName"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("FTP_PASSWORD_PLACEHOLDER")>
+        Public ReadOnly Property updatePassword() As String
+            Get
+                Return CType(Me("updatePassword"), String)
+            End Get
+        End Property
     End Class
 
     <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>
