@@ -14,7 +14,8 @@ runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.conso
 passed=0; failed=0
 for dll in tests/*/bin/*.Tests.dll; do
     [ -f "$dll" ] || continue
-    out=$(xvfb-run -a mono "$runner" "$dll" -noshadow -parallel none 2>&1); rc=$?
+    # -noreset: Xvfb would otherwise reset when its last client leaves, refusing the next program that starts then
+    out=$(xvfb-run -a -s "-screen 0 1280x1024x8 -noreset" mono "$runner" "$dll" -noshadow -parallel none 2>&1); rc=$?
     echo "$out"
     [ $rc -eq 0 ] || status=1
     line=$(echo "$out" | grep -E 'Total: [0-9]+' | tail -1)
