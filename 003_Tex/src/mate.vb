@@ -62,23 +62,22 @@ Public Class mate
         Dim errCode As Integer = acedInvoke(result.UnmanagedObject, rb)
         result.Dispose()
         ' Any return code other than 5100 counts as a failure.
-        If errCode <> CInt(5100) Then
+        If errCode <> 5100 Then
             Throw New System.Exception("Something wrong")
         End If
     End Sub
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-        Dim aaa As String
+        Dim selecao As String
         ' Saved first because atualiza reloads both lists through carregainicio, which resets the
         ' selection to the first material.
-        aaa = UltimaSelec
+        selecao = UltimaSelec
         trocatextura()
-        ListBox1.SelectedIndex = aaa
+        ListBox1.SelectedIndex = selecao
         chamamate2()
     End Sub
     Private Sub ListBox1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListBox1.SelectedIndexChanged
         Dim FSO As Object
         Dim numero As Integer = 1
-        Dim modo As Integer = 2
         FSO = CreateObject("Scripting.FileSystemObject")
 
         With FSO.OpenTextFile(pastadomus & "passo.txt", numero)
@@ -118,7 +117,7 @@ Public Class mate
         ' The list file changes only when f.dr is 1. Otherwise the dialog leaves everything
         ' untouched.
         If f.dr = 1 Then
-            novatext = CStr(f.dirtx)
+            novatext = f.dirtx
             Label2.Text = novatext
             PictureBox1.Image = Bitmap.FromFile(novatext)
             atualiza()
@@ -128,19 +127,16 @@ Public Class mate
     Sub atualiza()
         Dim aquivosel As String
         aquivosel = ListBox3.SelectedItem.ToString
-        Dim novapath As String
-        novapath = novatext
         Dim FSO2 As Object
         FSO2 = CreateObject("Scripting.FileSystemObject")
         Dim F2 As Object
         F2 = FSO2.OpenTextFile(pastadomus & "passo.txt", 1)
         Dim fname As String
         fname = ""
-        Dim s, b, i As Integer
+        Dim s As Integer
         Dim line As Object
         Dim path2 As Object
         Dim F21 As Object
-        Dim line2 As String
         ' Starts at -1 so that the first line read gets index 0.
         s = -1
         While Not F2.AtEndofStream = True
@@ -171,7 +167,6 @@ Public Class mate
         Dim FSO As Object
         Dim F As Object
         Dim numero As Integer = 1
-        Dim modo As Integer = 2
         FSO = CreateObject("Scripting.FileSystemObject")
 
         F = FSO.OpenTextFile(pastadomus & "materiaisprojeto.txt", numero)
@@ -189,7 +184,6 @@ Public Class mate
         Dim FSO6 As Object
         Dim numero6 As Integer = 1
         contadorlist3 = 0
-        Dim modo6 As Integer = 2
         FSO6 = CreateObject("Scripting.FileSystemObject")
         With FSO6.OpenTextFile(pastadomus & "passo.txt", numero6)
             Do Until .AtEndOfStream = True
@@ -203,7 +197,6 @@ Public Class mate
             ' of range.
             ListBox3.SelectedIndex = passo
             localizacao = ListBox3.SelectedItem
-            localizacao.ToLower()
             If System.IO.File.Exists(localizacao.ToLower) Then
                 Label2.Text = localizacao.ToLower
                 PictureBox1.Image = Bitmap.FromFile(localizacao.ToLower)
@@ -211,7 +204,6 @@ Public Class mate
                 Label2.Text = "Não existe arquivo de texturas!"
                 PictureBox1.Image = Nothing
             End If
-            UltimaSelec = ""
             UltimaSelec = ListBox1.SelectedIndex
             .Close()
         End With
@@ -232,7 +224,7 @@ Public Class materiais
         Dim rb As IntPtr = IntPtr.Zero
         Dim errCode As Integer = acedInvoke(result.UnmanagedObject, rb)
         result.Dispose()
-        If errCode <> CInt(5100) Then
+        If errCode <> 5100 Then
             Throw New System.Exception("Something wrong")
         End If
     End Sub
@@ -240,8 +232,8 @@ Public Class materiais
         ' If c:MATE11 fails, the exception is thrown before the dialog is created, so no dialog
         ' opens.
         chamaMate11()
-        Dim a As New mate
-        a.ShowDialog()
-        a.Dispose()
+        Dim frm As New mate
+        frm.ShowDialog()
+        frm.Dispose()
     End Sub
 End Class
