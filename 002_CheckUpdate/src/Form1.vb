@@ -19,7 +19,7 @@ Public Class Form1
     Dim appFullName As String
     Dim appDirectory As String
     Dim appName As String
-    Dim MyApp As String = My.Application.Info.DirectoryPath & "\CheckUpdate.txt"
+    Dim LocalDateFile As String = My.Application.Info.DirectoryPath & "\CheckUpdate.txt"
 
     Dim DateFile As DateTime
 
@@ -29,23 +29,23 @@ Public Class Form1
     Private Function GetVersionDate(ByVal Version As DateTime, Optional ByVal Grava As Boolean = False) As Boolean
         Dim haveversion As Boolean = False
         Try
-            If File.Exists(MyApp) Then
-                Dim LocalDate As DateTime = Version
-                Dim sr As New StreamReader(MyApp)
-                Dim ServerDate As DateTime = sr.ReadToEnd
+            If File.Exists(LocalDateFile) Then
+                Dim ServerDate As DateTime = Version
+                Dim sr As New StreamReader(LocalDateFile)
+                Dim LocalDate As DateTime = sr.ReadToEnd
                 sr.Close()
-                If LocalDate > ServerDate Then
+                If ServerDate > LocalDate Then
                     haveversion = True
                     If Grava Then
-                        Dim sw As New StreamWriter(MyApp)
-                        sw.WriteLine(LocalDate)
+                        Dim sw As New StreamWriter(LocalDateFile)
+                        sw.WriteLine(ServerDate)
                         sw.Close()
                     End If
                 End If
             Else
                 haveversion = True
                 If Grava Then
-                    Dim sw As New StreamWriter(MyApp)
+                    Dim sw As New StreamWriter(LocalDateFile)
                     sw.WriteLine(Version)
                     sw.Close()
                 End If
