@@ -29,7 +29,7 @@ Public Class EditaMaterial
     'PROPRIEDADE DE INSTÂNCIA QUE RECEBERÁ A ROTA ALTERADA
     Public jjj As Integer
 
-    Public numLinhas As Integer = (0)
+    Public numLinhas As Integer = 0
     Public Rota As String = My.Application.Info.DirectoryPath
 
     Public Dimensao As String
@@ -57,8 +57,6 @@ Public Class EditaMaterial
     Public VisibFrm1 As Boolean
     Public Tpp As Integer
 
-    Private Const RTSTR As Integer = 5005
-
     <DllImport("accore.dll", EntryPoint:="acedGetSym", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.Cdecl)> _
     Private Shared Function acedGetSym(ByVal args As String, ByRef result As IntPtr) As Integer
     End Function
@@ -70,7 +68,7 @@ Public Class EditaMaterial
         acedGetSym(nome, rb)
         If rb = IntPtr.Zero Then Exit Function
         For Each tv As TypedValue In ResultBuffer.Create(rb, True)
-            If tv.TypeCode = RTSTR Then Return tv.Value
+            If tv.TypeCode = LispDataType.Text Then Return tv.Value
         Next
     End Function
 
@@ -119,8 +117,6 @@ Public Class EditaMaterial
     Public Sub AbreConexao()
         Try
             conexão.Open()
-            If conexão.State = ConnectionState.Open Then
-            End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MessageBox.Show(ex.Message)
         End Try
@@ -128,8 +124,8 @@ Public Class EditaMaterial
     End Sub
 
     'PREENCHE OS PARÂMETROS DO COMANDO DE ATUALIZAÇÃO DA PEÇA
-    Private Sub ParametrosPeca(ByVal cmd As SqlCommand, ByVal RevestimentoExt As String, ByVal RevestimentoInt As String, ByVal Fita As String, _
-                               ByVal rtr As String, ByVal Chapa As String, ByVal sol As String, ByVal iPecaPrincipal As Integer)
+    Private Sub ParametrosPeca(ByVal cmd As SqlCommand, ByVal RevestimentoExt As String, ByVal RevestimentoInt As String, ByVal FitaEsq As String, _
+                               ByVal FitaDir As String, ByVal FitaAcima As String, ByVal FitaAbaixo As String, ByVal iPecaPrincipal As Integer)
         ' The board code is stored with a space on each side and the coatings with a trailing
         ' space. An unchecked coating therefore saves as a single space, while an unchecked edge
         ' saves as an empty string.
@@ -138,10 +134,10 @@ Public Class EditaMaterial
         cmd.Parameters.AddWithValue("@RevestimentoInt", RevestimentoInt & " ")
         ' AddWithValue with a Nothing value leaves the parameter unsupplied and the command fails,
         ' so an unchecked side is sent as "".
-        cmd.Parameters.AddWithValue("@FitaEsq", If(Fita, ""))
-        cmd.Parameters.AddWithValue("@FitaDir", If(rtr, ""))
-        cmd.Parameters.AddWithValue("@FitaAcima", If(Chapa, ""))
-        cmd.Parameters.AddWithValue("@FitaAbaixo", If(sol, ""))
+        cmd.Parameters.AddWithValue("@FitaEsq", If(FitaEsq, ""))
+        cmd.Parameters.AddWithValue("@FitaDir", If(FitaDir, ""))
+        cmd.Parameters.AddWithValue("@FitaAcima", If(FitaAcima, ""))
+        cmd.Parameters.AddWithValue("@FitaAbaixo", If(FitaAbaixo, ""))
         cmd.Parameters.AddWithValue("@Outros", CStr(iPecaPrincipal))
         ' The WHERE clause compares trimmed columns, so the keys are trimmed the same way to match
         ' padded rows.
@@ -153,18 +149,10 @@ Public Class EditaMaterial
     Private Sub btnAltera_Click() Handles btnAltera.Click
         'Variáveis de texto e revestimento
 
-        Dim CodigoRevestimentoExt As String = Nothing
-        Dim CodigoRevestimentoInt As String = Nothing
-
-        Dim valorunit As Double = 0
         Dim RevestimentoExt As String = Nothing
-        Dim valorext As Double = 0
         Dim RevestimentoInt As String = Nothing
-        Dim valorint As Double = 0
-        Dim Chapa As String = Nothing
-        Dim valorunitc As Double = 0
-        Dim Fita As String = Nothing
-        Dim codoutros As String = Nothing
+        Dim FitaAcima As String = Nothing
+        Dim FitaEsq As String = Nothing
         Dim desc As String = Nothing
         Dim nome As String = Nothing
         Dim preco As Double = 0
@@ -176,34 +164,10 @@ Public Class EditaMaterial
         Dim valoroutro As Double = 0
         Dim Observ As String = Nothing
 
-        Dim sol As String = Nothing
-        Dim rtr As String = Nothing
+        Dim FitaAbaixo As String = Nothing
+        Dim FitaDir As String = Nothing
 
         Try
-
-            RevestimentoInt = Nothing
-            Fita = Nothing
-            Chapa = Nothing
-            rtr = Nothing
-            RevestimentoExt = Nothing
-            sol = Nothing
-            valorunit = 0
-            valorext = 0
-            valorint = 0
-            valorunitc = 0
-            CodigoRevestimentoExt = Nothing
-            CodigoRevestimentoInt = Nothing
-            codoutros = Nothing
-            nome = Nothing
-            desc = Nothing
-            tippf = Nothing
-            preco = 0
-            distancia1 = 0
-            distancia2 = 0
-
-            quant = 0
-            valoroutro = 0
-            Observ = Nothing
 
             ' conexão is Shared across every instance and may already be open. Opening an open
             ' SqlConnection throws, so it is closed first; the same close-then-open pattern recurs
@@ -236,23 +200,23 @@ Public Class EditaMaterial
             End If
 
             If chkEsquerda.Checked Then
-                Fita = Cbf3.SelectedValue
+                FitaEsq = Cbf3.SelectedValue
                 chkEsquerda.Checked = False
 
             End If
 
             If chkAcima.Checked Then
-                Chapa = Cbf1.SelectedValue
+                FitaAcima = Cbf1.SelectedValue
                 chkAcima.Checked = False
 
             End If
             If chkDireita.Checked Then
-                rtr = Cbf4.SelectedValue
+                FitaDir = Cbf4.SelectedValue
                 chkDireita.Checked = False
             End If
 
             If chkAbaixo.Checked Then
-                sol = Cbf2.SelectedValue
+                FitaAbaixo = Cbf2.SelectedValue
                 chkAbaixo.Checked = False
             End If
 
@@ -260,11 +224,11 @@ Public Class EditaMaterial
             ' written back, and this runs even when chkOutros is unchecked, so unchecking it and
             ' saving clears the stored items. The columns are trimmed so rows saved with padding
             ' still match.
-            Dim SacrilegioDeleta As String = "DELETE FROM dbo.OutrosEscolhidosTabelas" _
+            Dim sqlDeleta As String = "DELETE FROM dbo.OutrosEscolhidosTabelas" _
                                             & " Where lTRIM(RTRIM(Peca)) = @Peca" _
                                             & " and  RTRIM(LTRIM(NomeTabela)) = @NomeTabela " _
                                             & "And  Ltrim(Rtrim(TipoMovel)) = @TipoMovel"
-            Dim cmdd As SqlCommand = New SqlCommand(SacrilegioDeleta, conexão)
+            Dim cmdd As SqlCommand = New SqlCommand(sqlDeleta, conexão)
             cmdd.Parameters.AddWithValue("@Peca", RTrim(LTrim(PecaAtual)))
             cmdd.Parameters.AddWithValue("@NomeTabela", LTrim(RTrim(txtTabela.Text)))
             cmdd.Parameters.AddWithValue("@TipoMovel", RTrim(LTrim(txtTipo.Text)))
@@ -276,11 +240,6 @@ Public Class EditaMaterial
             'INSERIR AS OBSERVAÇÕES
             Observ = Mid(CodigoPeca, 1, 20)
             Dim iPecaPrincipal As Integer = 0
-            'dtreaderoutros traz os dados de saída
-            Dim dtreaderoutros As DbDataReader = Nothing
-            Dim Enter As String = Nothing
-            Dim k As Integer = 1
-            Dim msdatareader As DbDataReader = Nothing
             Dim i As Integer = 0
             Dim p As Integer = DtvOutros.RowCount
 
@@ -346,9 +305,8 @@ Public Class EditaMaterial
             'Começando updates condicionais das peças especiais
             If LTrim(RTrim(txtTipo.Text)) = "INF" And (LTrim(RTrim(PecaAtual))) = "fundo" Then
 
-                Dim sqlPeça As String = SqlAtualizaPeca
-                Dim cmdPeca As SqlCommand = New SqlCommand(sqlPeça, conexão)
-                ParametrosPeca(cmdPeca, RevestimentoExt, RevestimentoInt, Fita, rtr, Chapa, sol, iPecaPrincipal)
+                Dim cmdPeca As SqlCommand = New SqlCommand(SqlAtualizaPeca, conexão)
+                ParametrosPeca(cmdPeca, RevestimentoExt, RevestimentoInt, FitaEsq, FitaDir, FitaAcima, FitaAbaixo, iPecaPrincipal)
                 Dim resultsp As Integer = cmdPeca.ExecuteNonQuery()
                 If resultsp <= 0 Then
                     MsgBox("Nada foi atualizado na peça")
@@ -358,9 +316,8 @@ Public Class EditaMaterial
                 ' fundo. Since txtTipo now reads INT, the INT block below runs too and repeats the
                 ' update for fundo.
                 txtTipo.Text = "INT"
-                Dim sqlPeçaG As String = SqlAtualizaPeca
-                Dim cmdPecaG As SqlCommand = New SqlCommand(sqlPeçaG, conexão)
-                ParametrosPeca(cmdPecaG, RevestimentoExt, RevestimentoInt, Fita, rtr, Chapa, sol, iPecaPrincipal)
+                Dim cmdPecaG As SqlCommand = New SqlCommand(SqlAtualizaPeca, conexão)
+                ParametrosPeca(cmdPecaG, RevestimentoExt, RevestimentoInt, FitaEsq, FitaDir, FitaAcima, FitaAbaixo, iPecaPrincipal)
                 Dim resultspg As Integer = cmdPecaG.ExecuteNonQuery()
                 If resultspg <= 0 Then
                     MsgBox("Nada foi atualizado na peça")
@@ -371,18 +328,16 @@ Public Class EditaMaterial
             If LTrim(RTrim(txtTipo.Text)) = "INT" Then
 
                 If LTrim(RTrim(PecaAtual)) = "lateral" Then
-                    Dim sqlPeça As String = SqlAtualizaPeca
-                    Dim cmdPeca As SqlCommand = New SqlCommand(sqlPeça, conexão)
-                    ParametrosPeca(cmdPeca, RevestimentoExt, RevestimentoInt, Fita, rtr, Chapa, sol, iPecaPrincipal)
+                    Dim cmdPeca As SqlCommand = New SqlCommand(SqlAtualizaPeca, conexão)
+                    ParametrosPeca(cmdPeca, RevestimentoExt, RevestimentoInt, FitaEsq, FitaDir, FitaAcima, FitaAbaixo, iPecaPrincipal)
                     Dim resultsp As Integer = cmdPeca.ExecuteNonQuery()
                     If resultsp <= 0 Then
                         MsgBox("Nada foi atualizado na peça")
                     End If
                 ElseIf LTrim(RTrim(PecaAtual)) = "prateleira" Then
 
-                    Dim sqlPeça As String = SqlAtualizaPeca
-                    Dim cmdPeca As SqlCommand = New SqlCommand(sqlPeça, conexão)
-                    ParametrosPeca(cmdPeca, RevestimentoExt, RevestimentoInt, Fita, rtr, Chapa, sol, iPecaPrincipal)
+                    Dim cmdPeca As SqlCommand = New SqlCommand(SqlAtualizaPeca, conexão)
+                    ParametrosPeca(cmdPeca, RevestimentoExt, RevestimentoInt, FitaEsq, FitaDir, FitaAcima, FitaAbaixo, iPecaPrincipal)
                     Dim resultsp As Integer = cmdPeca.ExecuteNonQuery()
                     If resultsp <= 0 Then
                         MsgBox("Nada foi atualizado na peça")
@@ -390,46 +345,41 @@ Public Class EditaMaterial
                     ' Choosing prateleira also writes the same materials to the basei and topo
                     ' rows of this table and type. PecaAtual keeps the last name assigned here.
                     PecaAtual = "basei"
-                    Dim sqlPeça_2 As String = SqlAtualizaPeca
-                    Dim cmdPeca_2 As SqlCommand = New SqlCommand(sqlPeça_2, conexão)
-                    ParametrosPeca(cmdPeca_2, RevestimentoExt, RevestimentoInt, Fita, rtr, Chapa, sol, iPecaPrincipal)
-                    Dim resultsp_2 As Integer = cmdPeca_2.ExecuteNonQuery()
-                    If resultsp_2 <= 0 Then
+                    Dim cmdPecaBasei As SqlCommand = New SqlCommand(SqlAtualizaPeca, conexão)
+                    ParametrosPeca(cmdPecaBasei, RevestimentoExt, RevestimentoInt, FitaEsq, FitaDir, FitaAcima, FitaAbaixo, iPecaPrincipal)
+                    Dim resultspBasei As Integer = cmdPecaBasei.ExecuteNonQuery()
+                    If resultspBasei <= 0 Then
                         MsgBox("Nada foi atualizado na peça")
                     End If
                     PecaAtual = "topo"
-                    Dim sqlPeça_3 As String = SqlAtualizaPeca
-                    Dim cmdPeca_3 As SqlCommand = New SqlCommand(sqlPeça_3, conexão)
-                    ParametrosPeca(cmdPeca_3, RevestimentoExt, RevestimentoInt, Fita, rtr, Chapa, sol, iPecaPrincipal)
-                    Dim resultsp_3 As Integer = cmdPeca_3.ExecuteNonQuery()
-                    If resultsp_3 <= 0 Then
+                    Dim cmdPecaTopo As SqlCommand = New SqlCommand(SqlAtualizaPeca, conexão)
+                    ParametrosPeca(cmdPecaTopo, RevestimentoExt, RevestimentoInt, FitaEsq, FitaDir, FitaAcima, FitaAbaixo, iPecaPrincipal)
+                    Dim resultspTopo As Integer = cmdPecaTopo.ExecuteNonQuery()
+                    If resultspTopo <= 0 Then
                         MsgBox("Nada foi atualizado na peça")
                     End If
 
                 ElseIf LTrim(RTrim(PecaAtual)) = "fundo" Then
 
-                    Dim sqlPeça As String = SqlAtualizaPeca
-                    Dim cmdPeca As SqlCommand = New SqlCommand(sqlPeça, conexão)
-                    ParametrosPeca(cmdPeca, RevestimentoExt, RevestimentoInt, Fita, rtr, Chapa, sol, iPecaPrincipal)
+                    Dim cmdPeca As SqlCommand = New SqlCommand(SqlAtualizaPeca, conexão)
+                    ParametrosPeca(cmdPeca, RevestimentoExt, RevestimentoInt, FitaEsq, FitaDir, FitaAcima, FitaAbaixo, iPecaPrincipal)
                     Dim resultsp As Integer = cmdPeca.ExecuteNonQuery()
                     If resultsp <= 0 Then
                         MsgBox("Nada foi atualizado na peça")
                     End If
                 Else
-                    Dim sqlPeça_3 As String = SqlAtualizaPeca
-                    Dim cmdPeca_3 As SqlCommand = New SqlCommand(sqlPeça_3, conexão)
-                    ParametrosPeca(cmdPeca_3, RevestimentoExt, RevestimentoInt, Fita, rtr, Chapa, sol, iPecaPrincipal)
-                    Dim resultsp_3 As Integer = cmdPeca_3.ExecuteNonQuery()
-                    If resultsp_3 <= 0 Then
+                    Dim cmdPeca As SqlCommand = New SqlCommand(SqlAtualizaPeca, conexão)
+                    ParametrosPeca(cmdPeca, RevestimentoExt, RevestimentoInt, FitaEsq, FitaDir, FitaAcima, FitaAbaixo, iPecaPrincipal)
+                    Dim resultsp As Integer = cmdPeca.ExecuteNonQuery()
+                    If resultsp <= 0 Then
                         MsgBox("Nada foi atualizado na peça")
                     End If
                 End If
             Else 'Para todas as peças que não são do tipo INT
-                Dim sqlPeça_3 As String = SqlAtualizaPeca
-                Dim cmdPeca_3 As SqlCommand = New SqlCommand(sqlPeça_3, conexão)
-                ParametrosPeca(cmdPeca_3, RevestimentoExt, RevestimentoInt, Fita, rtr, Chapa, sol, iPecaPrincipal)
-                Dim resultsp_3 As Integer = cmdPeca_3.ExecuteNonQuery()
-                If resultsp_3 <= 0 Then
+                Dim cmdPeca As SqlCommand = New SqlCommand(SqlAtualizaPeca, conexão)
+                ParametrosPeca(cmdPeca, RevestimentoExt, RevestimentoInt, FitaEsq, FitaDir, FitaAcima, FitaAbaixo, iPecaPrincipal)
+                Dim resultsp As Integer = cmdPeca.ExecuteNonQuery()
+                If resultsp <= 0 Then
                     MsgBox("Nada foi atualizado na peça")
                 End If
 
@@ -467,16 +417,12 @@ Public Class EditaMaterial
         PreencherListas("Revestimento", Nothing, Nothing, ListBox1)
         PreencherListas("Revestimento", Nothing, Nothing, ListBox2)
 
-        Dim tabela As String = Nothing
         Dim frm1 As New _C__Orcamento_Orcamento_mdfDataSet
         Dim Cmmd As System.Data.Common.DbCommand
-        Dim CodigoTabela As String = Nothing
 
         Dim ntela As String = Nothing
-        Dim espessurapç As String = Nothing
 
-        ntela = CStr(LerVar("ntela"))
-        espessurapç = CStr(LerVar("espessura"))
+        ntela = LerVar("ntela")
 
         ' For these values of ntela the editor shows a notice and closes without loading anything.
         Select Case ntela
@@ -564,7 +510,6 @@ Public Class EditaMaterial
                 tam = Len(NomeTabela.ToString)
                 tam1 = tam - 2
                 txtTabela.Text = Mid(LTrim(RTrim((NomeTabela.ToString))), 1, tam1)
-                tam1 = Len(txtTabela.Text)
                 Me.Update()
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox(ex.Message & ": Falha na leitura do arquivo: " & rota2)
@@ -780,8 +725,6 @@ Public Class EditaMaterial
         Dim CodigoChapa As String = Nothing
 
         Dim flag As Boolean = False
-
-        Dim lista(100) As String
 
         If conexão.State <> ConnectionState.Closed Then
             conexão.Close()
@@ -1099,16 +1042,12 @@ Public Class EditaMaterial
         Dim rows As DataRow
         Dim teste As String = TextBox1.Text
 
-        Dim adic As Integer = Cbf3.SelectedIndex
-        Dim cont As Integer
-
         select_query = "Select * from Outros"
 
         cmmd = New SqlCommand(select_query, conexão)
         dr = New SqlDataAdapter(cmmd)
         ds = New DataSet
         dr.Fill(ds, "Outros")
-        cont = ds.Tables("Outros").Rows.Count
 
         ' Only whole numbers are accepted. The grid shows the quantity with N0, and the save
         ' converts it to Integer.
@@ -1342,22 +1281,17 @@ Public Class EditaMaterial
 
         Esp = Replace(Esp, ",", ".")
         Try
-            i = DtvChapas.Rows.Count - 1
             ' All rows are hidden, then only boards whose column 5 equals the requested thickness
             ' are shown again.
             For i = DtvChapas.Rows.Count - 1 To 0 Step -1
                 If i <> cm.Position Then DtvChapas.Rows(i).Visible = False
             Next
-            i = 0
             For j = 0 To DtvChapas.Rows.Count - 1
                 If CDbl(Replace(DtvChapas.Item(5, j).Value, ",", ".")) = Esp Then
                     DtvChapas.Rows(j).Visible = True
                 End If
-                i = 0
             Next
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
-            If IsNothing(ex) Then
-            End If
         End Try
 
     End Sub

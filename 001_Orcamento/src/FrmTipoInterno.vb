@@ -12,7 +12,7 @@ Public Class FrmTipoInterno
 
     End Sub
 
-    Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSair.Click
+    Private Sub btnSair_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSair.Click
         Me.DialogResult = Windows.Forms.DialogResult.Cancel
         Me.Close()
     End Sub
@@ -37,8 +37,5 @@ Public Class FrmTipoInterno
     End Sub
 
     Private Sub FrmTipoInterno_Closing(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.FormClosing
-        If IsNothing(e) Then
-
-        End If
     End Sub
 End Class

@@ -19,9 +19,6 @@ Public Class FrmTipoPorta
     End Sub
 
     Private Sub FrmTipoPorta_FormClosing(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.FormClosing
-        If IsNothing(e) Then
-
-        End If
     End Sub
 
     Private Sub btnFrenteGV_Click(sender As Object, e As EventArgs) Handles btnFrenteGV.Click
