@@ -42,7 +42,6 @@ Public Class ListarEntidades
         Dim projeto, layerxd, handlexd, nomexd, registro, tipomov, itemtampo As String
         Dim descontar, tampo, cancelar As Boolean
         Dim itemcodigo, dados As String()
-        Dim Path As String = Nothing
         Dim linha As String = Nothing
         nome = Nothing
         descontar = False
@@ -60,9 +59,6 @@ Public Class ListarEntidades
         Dim y1 As Double = 0
         Dim z1 As Double = 0
         Dim PontoMax As New Point3d()
-        Dim Larg As Double = 0
-        Dim alt As Double = 0
-        Dim prof As Double = 0
         Dim PtMin As Point3d = Nothing
         Dim X2 As Double = 0
         Dim Y2 As Double = 0
@@ -102,8 +98,7 @@ Public Class ListarEntidades
                 Dim conta As Integer
 
                 If TypeOf ent Is Solid3d Then
-                    Dim hand As Autodesk.AutoCAD.DatabaseServices.Handle = ent.Handle
-                    Handle = hand.ToString()
+                    Handle = ent.Handle.ToString()
                     Layer = ent.Layer.ToString()
                     solido = ent
                     resbuf2d = solido.XData
@@ -274,14 +269,13 @@ Public Class ListarEntidades
 
                 ElseIf LCase(ent.ToString) = LCase("Autodesk.AutoCAD.DatabaseServices.BlockReference") Then
 
-                    Dim hand As Autodesk.AutoCAD.DatabaseServices.Handle = ent.Handle
-                    Handle = hand.ToString()
+                    Handle = ent.Handle.ToString()
                     Layer = ent.Layer.ToString()
 
                     Dim blkRef As BlockReference = ent
                     Dim resbuf As ResultBuffer = blkRef.XData
                     Dim attColl As AttributeCollection = blkRef.AttributeCollection
-                    Dim acBlkTbl As DBDictionary = trx.GetObject(db.GroupDictionaryId, _
+                    Dim acGrpDict As DBDictionary = trx.GetObject(db.GroupDictionaryId, _
                                                                 OpenMode.ForRead)
                     NomeBloco = Nothing
                     CodigoBloco = Nothing
@@ -432,9 +426,7 @@ Proximo:
             Dim FRM As New FrmNomeMod
             Dim Nomemovel As String = Nothing
             Dim opt As Integer = 0
-            Dim local As String = Nothing
             Dim desenho As String = Nothing
-            Dim entidade As String = Nothing
             Dim registro As String = Nothing
             Dim dominus As Boolean = False
             Dim nome, tampo, itembloco, Larg, prof, alt As String
@@ -442,16 +434,15 @@ Proximo:
             Dim ed As Editor = Core.Application.DocumentManager.MdiActiveDocument.Editor
             Dim db As Database = Core.Application.DocumentManager.MdiActiveDocument.Database
             Dim ID1, ID2 As ObjectId
-            Dim titulo As String = Nothing
             Dim cont As String = ""
             Dim bloco As Boolean = False
 
             Using trs As Transaction = db.TransactionManager.StartTransaction
                 MsgBox("Selecione os itens que compõem o módulo irreglar!", MsgBoxStyle.Information)
-                Dim promptSelResultSuave As PromptSelectionResult = _
+                Dim promptSelResult As PromptSelectionResult = _
                     ed.GetSelection()
 
-                If promptSelResultSuave.Status = PromptStatus.OK Then
+                If promptSelResult.Status = PromptStatus.OK Then
                     FRM.ShowDialog()
                     Nomemovel = FRM.TextBox1.Text
                     ' Exit Sub inside the Using disposes the transaction without a commit, so a
@@ -460,18 +451,18 @@ Proximo:
                         Exit Sub
                     End If
 
-                    Dim selected As SelectionSet = promptSelResultSuave.Value
+                    Dim selected As SelectionSet = promptSelResult.Value
                     Dim acBlkTb As BlockTable = _
                         trs.GetObject(db.BlockTableId, OpenMode.ForRead)
-                    Dim SelEnt As BlockTableRecord = _
+                    Dim acBlkTblRec As BlockTableRecord = _
                         trs.GetObject(acBlkTb(BlockTableRecord.ModelSpace), _
                                     OpenMode.ForRead)
-                    Dim acBlkTbl As DBDictionary = _
+                    Dim acGrpDict As DBDictionary = _
                         trs.GetObject(db.GroupDictionaryId, OpenMode.ForRead)
                     Dim acRecGroup As Group = _
                         New Group(Nomemovel, True)
-                    acBlkTbl.UpgradeOpen()
-                    ID1 = acBlkTbl.SetAt(Nomemovel, acRecGroup)
+                    acGrpDict.UpgradeOpen()
+                    ID1 = acGrpDict.SetAt(Nomemovel, acRecGroup)
                     trs.AddNewlyCreatedDBObject(acRecGroup, True)
                     For Each id As SelectedObject In selected
                         If Not IsDBNull(id) Then
@@ -486,11 +477,10 @@ Proximo:
                                     Dim resbuf As ResultBuffer = solido.XData
                                     Dim resbuf2 As New ResultBuffer
                                     Dim conta As Integer = 0
-                                    Dim descontar As String = ""
+                                    Dim tipomov As String = ""
                                     Dim MyString() As String
                                     ReDim MyString(3)
                                     Dim info As String = Nothing
-                                    Dim handle As String = solido.Handle.ToString
                                     Dim fim1 As String = Nothing
                                     desenho = Nothing
                                     Larg = Nothing
@@ -499,7 +489,7 @@ Proximo:
                                     nome = Nothing
                                     itembloco = Nothing
                                     tampo = Nothing
-                                    registro = CInt(1)
+                                    registro = 1
 
                                     If Not IsNothing(resbuf) Then
                                         For Each tv2d As TypedValue In resbuf
@@ -508,7 +498,7 @@ Proximo:
                                             End If
                                             If Trim(tv2d.TypeCode.ToString) = "1000" And dominus = True Then
                                                 MyString = Split(CStr(tv2d.Value), ";")
-                                                descontar = MyString(0)
+                                                tipomov = MyString(0)
                                                 conta = MyString.Count
                                                 If conta > 1 Then
                                                     info = MyString(1)
@@ -534,7 +524,7 @@ Proximo:
                                                 ' "PORTA;x;a;b;c;600;18;720;n;3" with module M1
                                                 ' becomes "PORTA;M1;a;b;c;600;18;720;n;3". A bare
                                                 ' "PORTA" becomes "PORTA;M1;;;;;;;;1".
-                                                fim1 = descontar & ";" & info & ";" & desenho & ";" & tampo & ";" & itembloco & ";" & Larg & ";" & prof & ";" & alt & ";" & nome & ";" & registro
+                                                fim1 = tipomov & ";" & info & ";" & desenho & ";" & tampo & ";" & itembloco & ";" & Larg & ";" & prof & ";" & alt & ";" & nome & ";" & registro
                                                 Dim itens(1) As TypedValue
                                                 itens(0) = New TypedValue(1001, "DOMUS")
                                                 itens(1) = New TypedValue(1000, fim1)
@@ -588,13 +578,11 @@ Proximo:
                                 ElseIf TypeOf ent Is MText Then
 
                                     Dim mtexto As MText = ent
-                                    Dim alignmentShift As Autodesk.AutoCAD.Geometry.Point3d = _
-                                        Autodesk.AutoCAD.Geometry.Point3d.Origin
                                     ' A selected MText takes the module name as its whole content.
                                     ' It is already in the drawing, so only a new one is appended.
                                     mtexto.Contents = Nomemovel
                                     If mtexto.ObjectId.IsNull Then
-                                        Dim idTexto As ObjectId = SelEnt.AppendEntity(mtexto)
+                                        acBlkTblRec.AppendEntity(mtexto)
                                         trs.AddNewlyCreatedDBObject(mtexto, True)
                                     End If
                                 End If
@@ -623,13 +611,10 @@ Proximo:
     <CommandMethod("LNM")> _
     Public Sub TabelasModulos()
         Dim nome, Codigo, itembloco, AttNome, registro, Command, Handle, Layer As String
-        Dim Seleção() As String
         Dim modulo As String = Nothing
         Dim doc As Document = Core.Application.DocumentManager.MdiActiveDocument
         Dim ed As Editor = Core.Application.DocumentManager.MdiActiveDocument.Editor
         Dim db As Database = Core.Application.DocumentManager.MdiActiveDocument.Database
-        Seleção = Nothing
-        Dim Path As String = Nothing
         nome = Nothing
         Codigo = Nothing
         itembloco = Nothing
