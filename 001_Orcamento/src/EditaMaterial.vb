@@ -153,7 +153,7 @@ Public Class EditaMaterial
         Dim RevestimentoInt As String = Nothing
         Dim FitaAcima As String = Nothing
         Dim FitaEsq As String = Nothing
-        Dim desc As String = Nothing
+        Dim codproduto As String = Nothing
         Dim nome As String = Nothing
         Dim preco As Double = 0
         Dim tippf As String = Nothing
@@ -251,7 +251,7 @@ Public Class EditaMaterial
                 While i < p
                     ' Trim strips the leading space that the insert below adds and that LerPeca
                     ' keeps, so each save-and-reload cycle stores exactly one leading space.
-                    desc = Trim(DtvOutros.Rows(i).Cells(0).Value) 'CODIGO DO PRODUTO'
+                    codproduto = Trim(DtvOutros.Rows(i).Cells(0).Value) 'CODIGO DO PRODUTO'
                     nome = Trim(DtvOutros.Rows(i).Cells(1).Value) 'DESCRIÇÃO DO PRODUTO
                     preco = Trim(DtvOutros.Rows(i).Cells(2).Value.ToString()) 'VALOR UNITÁRIO DO PRODUTO
                     quant = Trim(DtvOutros.Rows(i).Cells(3).Value.ToString())
@@ -264,7 +264,7 @@ Public Class EditaMaterial
                     distancia1 = DtvOutros.Rows(i).Cells(5).Value
                     distancia2 = DtvOutros.Rows(i).Cells(6).Value
                     ' Grid rows with an empty code are skipped, not inserted.
-                    If LTrim(RTrim(LCase(desc))) <> "" Then
+                    If LTrim(RTrim(LCase(codproduto))) <> "" Then
 
                         Try
                             Dim sql As String = "Insert Into dbo.OutrosEscolhidosTabelas" _
@@ -274,7 +274,7 @@ Public Class EditaMaterial
                             Dim cmd As SqlCommand = New SqlCommand(sql, conexão)
                             cmd.Parameters.AddWithValue("@NomeTabela", txtTabela.Text)
                             ' The code is stored with a leading space.
-                            cmd.Parameters.AddWithValue("@Codigo", " " & desc)
+                            cmd.Parameters.AddWithValue("@Codigo", " " & codproduto)
                             cmd.Parameters.AddWithValue("@TipoMovel", txtTipo.Text)
                             cmd.Parameters.AddWithValue("@Descricao", If(nome, ""))
                             cmd.Parameters.AddWithValue("@Peca", RTrim(LTrim(PecaAtual)))
